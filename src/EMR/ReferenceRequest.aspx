@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" Inherits="ReferenceRequest" CodeFile="ReferenceRequest.aspx.vb" %>
+<%@ Page Language="vb" AutoEventWireup="false" Inherits="ReferenceRequest" CodeBehind="ReferenceRequest.aspx.vb" %>
 
 <!DOCTYPE html>
 <html>
@@ -121,7 +121,7 @@
                     </td>
                 </tr>
             </table>
-            <asp:UpdatePanel ID="updPanel3" runat="server" style="width: 100%" UpdateMode="Conditional">
+            <asp:UpdatePanel ID="updPanel3" runat="server" UpdateMode="Conditional">
                 <ContentTemplate>
                     <div id="divAddNewRefReq" style="border: 1px solid gainsboro; width: 100%; margin-top: 5px;
                         float: left; height: 100%; text-align: left; color: #000000; background-color: #F5FAFF;">
