@@ -998,6 +998,20 @@ Partial Public Class ReferenceRequest
         End If
 
     End Sub
+    ' Feeds the department and doctor choosers: the doctors of deptCode (all when empty) whose name holds text.
+    <System.Web.Services.WebMethod()>
+    Public Shared Function GetDoctorList(ByVal deptCode As String, ByVal text As String) As List(Of Dictionary(Of String, String))
+        Dim objDocbll As New Cylaza.Mediware.CAS.Domain.DoctorBLL
+        Dim doctors As New List(Of Dictionary(Of String, String))
+        For Each row As DataRow In objDocbll.GetDoctorDepartment().Rows
+            If (String.IsNullOrEmpty(deptCode) OrElse row("DEPARTMENTCODE").ToString() = deptCode) AndAlso row("DocName").ToString().IndexOf(If(text, ""), StringComparison.OrdinalIgnoreCase) >= 0 Then
+                doctors.Add(New Dictionary(Of String, String) From {{"DocCode", row("DocCode").ToString()}, {"DocName", row("DocName").ToString()},
+                                                                   {"DeptCode", row("DEPARTMENTCODE").ToString()}, {"DeptDesc", row("DeptDesc").ToString()}})
+            End If
+        Next
+        Return doctors
+    End Function
+
     Protected Sub btnEditRef_ServerClick(sender As Object, e As EventArgs) Handles btnEditRef.ServerClick
         Dim dtNew As New DataTable()
         Dim dtRefer As New DataTable

@@ -4,31 +4,166 @@
 <html>
 
 <head>
+    <link rel="stylesheet" href="../node_modules/jquery-ui/dist/themes/base/jquery-ui.min.css" />
+    <script type="text/javascript" src="../node_modules/jquery/dist/jquery.min.js"></script>
+    <script type="text/javascript" src="../node_modules/jquery-ui/dist/jquery-ui.min.js"></script>
+    <style type="text/css">
+        #divMessage { display: none; padding: 4px 8px; margin: 4px 0; }
+        .msgInfo { background-color: #DFF0D8; } .msgWarning { background-color: #FCF8E3; } .msgError { background-color: #F2DEDE; }
+    </style>
     <script type="text/javascript">
-        <%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>
-        <%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>
-        <%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>');
-            }
-            else {
-                $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>
-        <%= HttpUtility.JavaScriptStringEncode(Request("CheckConsultday"))%>
-        <%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>');
-                    DrawDatePicker();
+        // Shows a message (kind: Warning, Info or Error) on the page.
+        function ShowError(kind, text) {
+            $(function () {
+                $('#divMessage').stop(true, true).attr('class', 'msg' + kind).text(text).show().delay(6000).fadeOut('slow');
+            });
+        }
 
+        // Asks before cancelling request reqSlNo; the server already holds the number and the action.
+        function CancelRequest(reqSlNo) {
+            $(function () {
+                $('#TxtCancellationRemarks').attr('data-vrqslno', reqSlNo);
+                $('.divCancelVisitMsgBox').show();
+            });
+        }
+
+        // Keeps each textarea's text within its maxlength.
+        function setMaxlength() {
+            $('textarea[maxlength]').off('input.maxlength').on('input.maxlength', function () {
+                var max = parseInt($(this).attr('maxlength'), 10);
+                if (this.value.length > max) {
+                    this.value = this.value.substr(0, max);
+                }
+            });
+        }
+
+        // The picker chooses another day in the same format; Advance Booking keeps a time.
+        function DrawDatePicker() {
+            $('#txtRequestDate').datepicker({
+                dateFormat: 'dd/mm/yy',
+                defaultDate: '<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>',
+                onSelect: function (day) {
+                    if ($('#cmbRequestType').val() == 'B') {
+                        $(this).val(day + '<%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>'.substr(10));
+                    }
+                }
+            });
+        }
+
+        // The date box holds today, with the time while Advance Booking is chosen.
+        function SetRequestDate() {
+            if ($('#txtRequestDate').val() == '') {
+                if ('<%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>' != 'Y' && $('#cmbRequestType').val() == 'B') {
+                    $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>');
                 }
                 else {
-                    $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>
-        <%= HttpUtility.JavaScriptStringEncode(Request("PT_NO"))%>' + "&DoCode=" + '<%= HttpUtility.JavaScriptStringEncode(Request("DoCode"))%>' + "&Popup=Y&VisitNo=" + '<%= HttpUtility.JavaScriptStringEncode(Request("VisitNo"))%>' + "&VrqSlno=" + VrqSlno + "&IpNo=" + '<%= HttpUtility.JavaScriptStringEncode(Request("IpNo"))%>
-        <%= HttpUtility.JavaScriptStringEncode(Request("DoCode"))%>
-        <%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>
-        <%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>
-        <%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>
-        <%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>
+                    $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>');
+                }
+            }
+            RequestTypeChanged(false);
+        }
+
+        function RequestTypeChanged(reset) {
+            $('#txtRequestDate').datepicker('destroy');
+            if ('<%= HttpUtility.JavaScriptStringEncode(Request("CheckConsultday"))%>' == 'Y' || $('#cmbRequestType').val() == 'B') {
+                if ($('#cmbRequestType').val() == 'B') {
+                    if (reset) $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>');
+                    DrawDatePicker();
+                }
+                else {
+                    if (reset) $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>');
+                    DrawDatePicker();
+                }
+            }
+            else if (reset) {
+                $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>');
+            }
+        }
+
+        // Doctors with their departments from the page method, narrowed to a department and to the typed text.
+        function GetDoctors(deptCode, text, done) {
+            $.ajax({
+                type: 'POST', url: 'ReferenceRequest.aspx/GetDoctorList', contentType: 'application/json; charset=utf-8', dataType: 'json',
+                data: JSON.stringify({ deptCode: deptCode, text: text }),
+                success: function (result) { done(result.d); }
+            });
+        }
+
+        function DrawChoosers() {
+            $('#txtDept').autocomplete({
+                minLength: 0,
+                source: function (request, response) {
+                    GetDoctors('', '', function (doctors) {
+                        var seen = {}, departments = [];
+                        $.each(doctors, function (i, doctor) {
+                            if (doctor.DeptCode && !seen[doctor.DeptCode]) {
+                                seen[doctor.DeptCode] = true;
+                                departments.push({ label: doctor.DeptDesc, value: doctor.DeptDesc, code: doctor.DeptCode });
+                            }
+                        });
+                        response($.ui.autocomplete.filter(departments, request.term));
+                    });
+                },
+                select: function (event, ui) {
+                    $('#hdnDeptCode').val(ui.item.code);
+                    $('#hdntxtDept').val(ui.item.value);
+                    $('#txtDoctorName, #hidDoctorCode').val('');
+                }
+            }).on('focus', function () { $(this).autocomplete('search', $(this).val()); })
+              .on('change', function () { if ($(this).val() == '') $('#hdnDeptCode, #hdntxtDept').val(''); });
+            $('#txtDoctorName').autocomplete({
+                minLength: 0,
+                source: function (request, response) {
+                    GetDoctors($('#hdnDeptCode').val(), request.term, function (doctors) {
+                        response($.map(doctors, function (doctor) {
+                            return { label: doctor.DocName + ' (' + doctor.DeptDesc + ')', value: doctor.DocName, code: doctor.DocCode };
+                        }));
+                    });
+                },
+                select: function (event, ui) { $('#hidDoctorCode').val(ui.item.code); }
+            }).on('focus', function () { $(this).autocomplete('search', $(this).val()); });
+        }
+
+        // Runs after the page loads and after every partial postback.
+        function pageLoad(sender, args) {
+            DrawChoosers();
+            setMaxlength();
+            if (!args.get_isPartialLoad()) {
+                if ($('#hdnPatDoCode').val() == '') $('#hdnPatDoCode').val('<%= HttpUtility.JavaScriptStringEncode(Request("DoCode"))%>');
+                if ('<%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>' == 'Y') $('#tdDdlHospital').hide();
+                SetRequestDate();
+                if ('<%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>' == 'Y' && $('#cmbRequestType').val() != 'A') {
+                    $('#cmbRequestType').val('A').change();
+                }
+            }
+        }
+
+        $(document).on('change', '#cmbRequestType', function () {
+            $('#hdnRequestType').val($(this).val());
+            RequestTypeChanged(true);
+        });
+        $(document).on('change', '#DdlHospital', function () { $('#hdnHoCode').val($(this).val()); });
+        $(document).on('change', '#ddlAdmitReason', function () { $('#hdnReasoncode').val($(this).val()); });
+        $(document).on('click', '#btnYes', function () {
+            $('.divCancelVisitMsgBox').hide();
+            $('#btnForVisitCancel').click();
+        });
+        $(document).on('click', '.btnPrint', function () {
+            var VrqSlno = $(this).attr('data-vrqslno');
+            window.open('ReferenceRequestPrint.aspx?PT_NO=' + '<%= HttpUtility.JavaScriptStringEncode(Request("PT_NO"))%>' + "&DoCode=" + '<%= HttpUtility.JavaScriptStringEncode(Request("DoCode"))%>' + "&Popup=Y&VisitNo=" + '<%= HttpUtility.JavaScriptStringEncode(Request("VisitNo"))%>' + "&VrqSlno=" + VrqSlno + "&IpNo=" + '<%= HttpUtility.JavaScriptStringEncode(Request("IpNo"))%>', '_blank');
+        });
+        $(document).on('keydown', function (e) {
+            if (e.altKey && (e.key == 's' || e.key == 'S')) {
+                e.preventDefault();
+                $('#btSave').click();
+            }
+        });
     </script>
 </head>
 <body>
     <form id="form1" runat="server">
     <asp:ScriptManager ID="ScriptManager1" runat="server"></asp:ScriptManager>
+        <div id="divMessage"></div>
         <div id="BedTable" style="width: 100%; text-align: center; color: black; height: 27px">
             <table style="width: 100%;" class="EMRFormTbl">
                 <tr style="width:100%">
@@ -201,7 +336,7 @@
                                             </FooterTemplate>
                             </asp:Repeater>
                                     </div>
-
+                    </div>
                       
                     </ContentTemplate>
                 <Triggers>
@@ -294,12 +429,12 @@
                                                                 CommandName="EditRow" CommandArgument='<%# Convert.ToString(DirectCast(Container, RepeaterItem).DataItem("VREQSLNO"), Globalization.CultureInfo.CurrentCulture)%>' />
                                                             </td>
                                                             <td style="border-width: 2px; border-color: #DCDCDC;width:5%;">
-                                                                <img class="btnPrint NewButton" id="btnPrint" title="Print" src="../img/print.png" style="padding: 0px; cursor: pointer;"  data-vrqslno='<%# Convert.ToString(DirectCast(Container, RepeaterItem).DataItem("VREQSLNO"), Globalization.CultureInfo.CurrentCulture)%>' />
+                                                                <img class="btnPrint NewButton" id="btnPrint" title="Print" src="../Img/print.png" style="padding: 0px; cursor: pointer;"  data-vrqslno='<%# Convert.ToString(DirectCast(Container, RepeaterItem).DataItem("VREQSLNO"), Globalization.CultureInfo.CurrentCulture)%>' />
                                                                 <asp:ImageButton ID="btnDel" runat="server" title="Clear" Style="padding: 0px; cursor: pointer;
                                                                     top: 4px;" CssClass="NewButton" ImageUrl="../Img/clear.png" ToolTip="Delete Row"
                                                                     CommandName="DelRow" CommandArgument='<%# Convert.ToString(DirectCast(Container, RepeaterItem).DataItem("VREQSLNO"), Globalization.CultureInfo.CurrentCulture)%>' />
                                                                 <asp:ImageButton ID="btnCancelConvert" runat="server" title="Clear" Style="padding: 0px;
-                                                                    cursor: pointer; top: 4px;" CssClass="NewButton" ImageUrl="../Img/Clear.png"
+                                                                    cursor: pointer; top: 4px;" CssClass="NewButton" ImageUrl="../Img/clear.png"
                                                                     ToolTip="Cancel  Request" CommandName="CancelConvert" CommandArgument='<%# Convert.ToString(DirectCast(Container, RepeaterItem).DataItem("VREQSLNO"), Globalization.CultureInfo.CurrentCulture)%>' />
                                                             </td>
                                                         </tr>
@@ -328,7 +463,6 @@
                             <input class='btnAction1' tabindex="3" style="background-color: #3979ce; color: #fff"
                                 type='button' value='No' onclick='$(".divCancelVisitMsgBox").hide();' />
                         </div>
-                    </div>
                 </ContentTemplate>
                 <Triggers>
                     <asp:AsyncPostBackTrigger ControlID="btSave" EventName="Click" />
