@@ -14,7 +14,7 @@ mono=$!
 nginx -p "$root/host/" -c nginx.conf
 if [ "$1" = test ]; then
     rm -f src/App_Data/emr.db
-    for i in $(seq 60); do curl -s -o /dev/null http://127.0.0.1:8080/stubs/Login.aspx && break; sleep 1; done
+    for i in $(seq 60); do curl -sf -o /dev/null http://127.0.0.1:8080/stubs/Login.aspx && break; sleep 1; done
     dotnet test tests/Tests.vbproj
 else
     echo "Serving http://127.0.0.1:8080/ (Ctrl+C stops)"
