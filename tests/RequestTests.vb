@@ -57,12 +57,14 @@ Public Class RequestTests
         Dim browser As Browser = OpenOp("")
         AddDoctor(browser, "D003", "Chitra Nair")
         AddDoctor(browser, "D005", "Elsa Joseph")
+        Browser.Sql("UPDATE VISIT SET EMERGENCY = 'Y', ISDONOR = 'Y' WHERE VISITSLNO = '1001'")
         Dim html As String = browser.Post("btSave", ("reqtype", "chkUrgent"), ("hdnHoCode", "H02"), (Doctor3 & "txtRemark", "Chest pain review"), ("rptRequestDoctor$ctl02$chkApprov", Nothing))
         Assert.Contains("ShowError('Info','Data Saved')", html)
         Assert.Contains("Dr.Chitra Nair", html)
         Assert.Contains("Chest pain review", html)
         Assert.Equal("V|U|Y|H02|N|1001|Chest pain review", Saved("VISITTYPECODE, REQTYPE, VAPPROVALREQ, VRC_REQTOMHCODE, VREQCANCEL, VREQVISITSLNO, VISITREMARKS", "D003"))
         Assert.Equal("N", Saved("VAPPROVALREQ", "D005"))
+        Assert.Equal("Y|Y|2", Saved("EMERGENCY, ISDONOR, VSC_SLNO_UNIQ", "D003"))
         Assert.Equal("C|N|N", Browser.Sql("SELECT VSC_STATUS, RECONSULT, RSLTREADY FROM VISIT WHERE VISITSLNO = '1001'"))
     End Sub
 
@@ -75,6 +77,16 @@ Public Class RequestTests
         AddDoctor(browser, "D003", "Chitra Nair", ("hdnHoCode", "H02"))
         Assert.Contains("ShowError('Warning','Reference Request Already Generated for this Doctor on the Same Date')", browser.Post("btSave", (Doctor3 & "txtRemark", "Again")))
         Assert.Equal("1", Browser.Sql("SELECT COUNT(*) FROM VISITREQUEST WHERE VREQTODOCODE = 'D003'"))
+    End Sub
+
+    <Fact>
+    Public Sub FailedSaveKeepsNothing()
+        Dim browser As Browser = OpenOp("")
+        AddDoctor(browser, "D003", "Chitra Nair")
+        AddDoctor(browser, "D005", "Elsa Joseph")
+        Browser.Sql("CREATE TRIGGER REFUSE BEFORE INSERT ON VISITREQUEST WHEN NEW.VREQTODOCODE = 'D005' BEGIN SELECT RAISE(ABORT, 'refused'); END")
+        Assert.Contains("ShowError('Error','Failed Save.')", browser.Post("btSave"))
+        Assert.Equal("2", Browser.Sql("SELECT COUNT(*) FROM VISITREQUEST"))
     End Sub
 
     <Fact>
