@@ -50,33 +50,16 @@
             });
         }
 
-        // The date box holds today, with the time while Advance Booking is chosen.
-        function SetRequestDate() {
-            if ($('#txtRequestDate').val() == '') {
-                if ('<%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>' != 'Y' && $('#cmbRequestType').val() == 'B') {
-                    $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>');
-                }
-                else {
-                    $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>');
-                }
+        // With reset, the date box gets today, with the time while Advance Booking is chosen;
+        // the picker serves Advance Booking, and every type with CheckConsultday=Y.
+        function SetRequestDate(reset) {
+            var booking = $('#cmbRequestType').val() == 'B';
+            if (reset) {
+                $('#txtRequestDate').val(booking ? '<%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>' : '<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>');
             }
-            RequestTypeChanged(false);
-        }
-
-        function RequestTypeChanged(reset) {
             $('#txtRequestDate').datepicker('destroy');
-            if ('<%= HttpUtility.JavaScriptStringEncode(Request("CheckConsultday"))%>' == 'Y' || $('#cmbRequestType').val() == 'B') {
-                if ($('#cmbRequestType').val() == 'B') {
-                    if (reset) $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy hh:mm tt", Globalization.CultureInfo.InvariantCulture)%>');
-                    DrawDatePicker();
-                }
-                else {
-                    if (reset) $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>');
-                    DrawDatePicker();
-                }
-            }
-            else if (reset) {
-                $('#txtRequestDate').val('<%= DateTime.Now.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)%>');
+            if ('<%= HttpUtility.JavaScriptStringEncode(Request("CheckConsultday"))%>' == 'Y' || booking) {
+                DrawDatePicker();
             }
         }
 
@@ -131,7 +114,7 @@
             if (!args.get_isPartialLoad()) {
                 if ($('#hdnPatDoCode').val() == '') $('#hdnPatDoCode').val('<%= HttpUtility.JavaScriptStringEncode(Request("DoCode"))%>');
                 if ('<%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>' == 'Y') $('#tdDdlHospital').hide();
-                SetRequestDate();
+                SetRequestDate($('#txtRequestDate').val() == '');
                 if ('<%= HttpUtility.JavaScriptStringEncode(Request("AdmissionOnly"))%>' == 'Y' && $('#cmbRequestType').val() != 'A') {
                     $('#cmbRequestType').val('A').change();
                 }
@@ -140,7 +123,7 @@
 
         $(document).on('change', '#cmbRequestType', function () {
             $('#hdnRequestType').val($(this).val());
-            RequestTypeChanged(true);
+            SetRequestDate(true);
         });
         $(document).on('change', '#DdlHospital', function () { $('#hdnHoCode').val($(this).val()); });
         $(document).on('change', '#ddlAdmitReason', function () { $('#hdnReasoncode').val($(this).val()); });
