@@ -612,6 +612,8 @@ Partial Public Class ReferenceRequest
 
 
             Catch ex As Exception
+                objGenFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl() & "", ex, "", "")
+                RunScript("ShowError('Error','Failed Save.');")
                 Return False
 
             End Try

@@ -152,6 +152,9 @@ Public Class RequestTests
         AddDoctor(browser, "D005", "Elsa Joseph")
         Assert.Contains("Data Saved", browser.Post("btSave"))
         Assert.Equal("I|IP5001|", Saved("VISITTYPECODE, VREQIPNO, IFNULL(VREQVISITSLNO, '')", "D005"))
+        browser.Open(Browser.Page & "IP&DoCode=D001&IpNo=IP5002")
+        AddDoctor(browser, "D003", "Chitra Nair")
+        Assert.Contains("ShowError('Error','Failed Save.')", browser.Post("btSave"))
     End Sub
 
     <Fact>
