@@ -777,7 +777,7 @@ Partial Public Class ReferenceRequest
         hdnCancelActionFor.Value = e.CommandName()
     End Sub
 
-    Protected Sub rptItemSelection_ItemDataBound(ByVal sender As Object, ByVal e As RepeaterItemEventArgs) Handles rptPreviousPresc.ItemDataBound
+    Protected Sub rptPreviousPresc_ItemDataBound(ByVal sender As Object, ByVal e As RepeaterItemEventArgs) Handles rptPreviousPresc.ItemDataBound
 
         Dim Objhidvsislno As New HtmlInputHidden
         Dim ObjhidCancel As New HtmlInputHidden
