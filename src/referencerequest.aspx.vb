@@ -914,8 +914,7 @@ Partial Public Class ReferenceRequest
 
         Try
             Dim objRefBll As New Cylaza.Mediware.CAS.Domain.ReferenceBLL
-            Dim dtOPLastConsult As New DataTable
-            Dim objRefabll As New Cylaza.Mediware.CAS.Domain.ReferenceBLL
+            Dim dtRefer As New DataTable
             If hdnVisitNoForCancel.Value <> "" Then
 
                 If hdnCancelActionFor.Value = "DelRow" Then
@@ -927,23 +926,23 @@ Partial Public Class ReferenceRequest
                         objGenFn.RunScript(Page, "ShowError('Error','Error, Cannot Cancelled Visit')", False)
                     End If
                 ElseIf hdnCancelActionFor.Value = "CancelConvert" Then
-                    Dim VisitType As String = ""
-                    Dim ReType As DateTime
-                    Dim ReType1 As String = ""
-                    dtOPLastConsult = objRefabll.GetReferenceItems(Request("PT_NO"), Request("DOCODE"), Nothing, "", "", "")
-                    For Each drow As DataRow In dtOPLastConsult.Rows
+                    Dim ReqSlNo As String = ""
+                    Dim ReqDate As DateTime
+                    Dim VisitTypeCode As String = ""
+                    dtRefer = objRefBll.GetReferenceItems(Request("PT_NO"), Request("DOCODE"), Nothing, "", "", "")
+                    For Each drow As DataRow In dtRefer.Rows
                         If drow("VREQSLNO") = hdnVisitNoForCancel.Value Then
-                            VisitType = drow("VREQSLNO")
-                            objGenFn.ConvertToDate(drow("VREQTODATE"), ReType, "dd/MM/yyyy")
-                            ReType1 = drow("VISITTYPECODE")
+                            ReqSlNo = drow("VREQSLNO")
+                            objGenFn.ConvertToDate(drow("VREQTODATE"), ReqDate, "dd/MM/yyyy")
+                            VisitTypeCode = drow("VISITTYPECODE")
                         End If
 
                     Next
-                    If String.IsNullOrEmpty(VisitType) = True Or String.IsNullOrEmpty(ReType1) = True Then
+                    If String.IsNullOrEmpty(ReqSlNo) = True Or String.IsNullOrEmpty(VisitTypeCode) = True Then
                         objGenFn.RunScript(Page, "ShowError('Error','Error, Cannot Cancel Visit')", False)
                         Exit Sub
                     End If
-                    Dim blnres As Boolean = objRefBll.ReferedPatientConsultedCancel(Request("Pt_no"), VisitType, ReType, ReType1)
+                    Dim blnres As Boolean = objRefBll.ReferedPatientConsultedCancel(Request("Pt_no"), ReqSlNo, ReqDate, VisitTypeCode)
                     If IsNothing(blnres) = True Then
                         objGenFn.RunScript(Page, "ShowError('Error','Error on Visit Cancel')", True)
                     ElseIf blnres = True Then
