@@ -359,15 +359,13 @@ Partial Public Class ReferenceRequest
             Dim lstRefer As New List(Of Cylaza.Mediware.CAS.Core.ReferenceDto)()
             Dim Refereritem As Cylaza.Mediware.CAS.Core.ReferenceDto
             Dim objRefbll As New Cylaza.Mediware.CAS.Domain.ReferenceBLL
-            Dim hidReqNo As HtmlInputHidden
             Dim chkApprov As HtmlInputCheckBox
             Dim rptHidDocCode As New HtmlInputHidden
             Dim rptTxtBox As New HtmlTextArea
-            Dim dtDocName As String
             Dim hidToDocode As HtmlInputHidden
             Dim hidReqToDate As HtmlInputHidden
             Dim reqtype As HtmlInputHidden
-            Dim ExistisAdmissionDate As DateTime
+            Dim ExistingReqDate As DateTime
             Dim objVisitBll As New Cylaza.Mediware.CAS.Domain.VisitBLL
             Dim VisitDTO As New Cylaza.Mediware.CAS.Core.VisitDto
             Dim objDocbll As Cylaza.Mediware.CAS.Domain.DoctorBLL
@@ -451,16 +449,16 @@ Partial Public Class ReferenceRequest
 
 
                         If reqtype.Value = "B" Then
-                            If Not objGenFun.ConvertToDate(hidReqToDate.Value, ExistisAdmissionDate, "dd/MM/yyyy hh:mm tt") Then
+                            If Not objGenFun.ConvertToDate(hidReqToDate.Value, ExistingReqDate, "dd/MM/yyyy hh:mm tt") Then
                                 Return False
                             End If
                         Else
-                            If Not objGenFun.ConvertToDate(hidReqToDate.Value, ExistisAdmissionDate, "dd/MM/yyyy") Then
+                            If Not objGenFun.ConvertToDate(hidReqToDate.Value, ExistingReqDate, "dd/MM/yyyy") Then
                                 Return False
                             End If
                         End If
 
-                        If hidToDocode.Value = Refereritem.ReqToDoctorCode And ExistisAdmissionDate.Equals(Refereritem.VisiReqToDate) And cmbRequestType.SelectedValue.Trim = reqtype.Value And hdnEditReqNo.Value = "" Then
+                        If hidToDocode.Value = Refereritem.ReqToDoctorCode And ExistingReqDate.Equals(Refereritem.VisiReqToDate) And cmbRequestType.SelectedValue.Trim = reqtype.Value And hdnEditReqNo.Value = "" Then
                             RunScript("ShowError('Warning','Reference Request Already Generated for this Doctor on the Same Date');")
                             Return False
                         End If
@@ -574,8 +572,8 @@ Partial Public Class ReferenceRequest
                 End If
                 If lstRefer.Count > 0 Then
 
-                    Dim savew_admitno As String = ""
-                    If objRefbll.Save(lstRefer, savew_admitno, "", OpConsultdto, ModuleCode) = True Then
+                    Dim AdmitNo As String = ""
+                    If objRefbll.Save(lstRefer, AdmitNo, "", OpConsultdto, ModuleCode) = True Then
                         rptRequestDoctor.DataSource = Nothing
                         rptRequestDoctor.DataBind()
                         If Request("OPIP") = "OP" Then
