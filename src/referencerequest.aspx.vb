@@ -106,7 +106,6 @@ Partial Public Class ReferenceRequest
     Private Sub DisableControls()
         Try
             Dim objOPBll As New Cylaza.Mediware.CAS.Domain.OpConsultBLL
-            Dim objIPBll As New Cylaza.Mediware.CAS.Domain.IPConsultBLL
             If Request("OPIP") = "OP" Then
                 If objOPBll.IsEditable(Request("VisitNo"), Request("pt_no"), Request("DoCode")) = False Then
                     RunScript("$(document).ready(function() {    $('input, select,  textarea').attr('disabled','disabled'); });")
@@ -135,11 +134,10 @@ Partial Public Class ReferenceRequest
         Dim chkApprov As New HtmlInputCheckBox
         Dim rptTxtBox As New HtmlTextArea
         Dim IsApprochecked As Boolean
-        Dim hidToDoCode As New HtmlInputHidden
-        Dim hidToDocode1 As New HtmlInputHidden
-        Dim hidReqToDate1 As New HtmlInputHidden
+        Dim hidToDocode As New HtmlInputHidden
+        Dim hidReqToDate As New HtmlInputHidden
         Dim reqtype As New HtmlInputHidden
-        Dim ReqByMhCode1 As New HtmlInputHidden
+        Dim ReqByMhCode As New HtmlInputHidden
         IsApprochecked = True
         For i As Integer = 0 To rptRequestDoctor.Items.Count - 1
             rptlabDocName = rptRequestDoctor.Items(i).FindControl("lblDOCNAME")
@@ -160,12 +158,12 @@ Partial Public Class ReferenceRequest
         Next
 
         For i As Integer = 0 To rptPreviousPresc.Items.Count - 1
-            hidReqToDate1 = rptPreviousPresc.Items(i).FindControl("hidReqToDate")
-            hidToDocode1 = rptPreviousPresc.Items(i).FindControl("hidToDoCode")
-            ReqByMhCode1 = rptPreviousPresc.Items(i).FindControl("ReqMhCode")
+            hidReqToDate = rptPreviousPresc.Items(i).FindControl("hidReqToDate")
+            hidToDocode = rptPreviousPresc.Items(i).FindControl("hidToDoCode")
+            ReqByMhCode = rptPreviousPresc.Items(i).FindControl("ReqMhCode")
             reqtype = rptPreviousPresc.Items(i).FindControl("hdnreqtype")
 
-            If hidToDocode1.Value = hidDoctorCode.Value And txtRequestDate.Value.Trim = hidReqToDate1.Value.Trim And cmbRequestType.SelectedValue.Trim = reqtype.Value And ReqByMhCode1.Value.Trim = hdnHoCode.Value.Trim Then
+            If hidToDocode.Value = hidDoctorCode.Value And txtRequestDate.Value.Trim = hidReqToDate.Value.Trim And cmbRequestType.SelectedValue.Trim = reqtype.Value And ReqByMhCode.Value.Trim = hdnHoCode.Value.Trim Then
                 If cmbRequestType.SelectedValue.Trim = "A" Then
                     RunScript("ShowError('Warning','Admission Request Already Generated for this Doctor on the Same Date');")
                 Else
@@ -678,8 +676,6 @@ Partial Public Class ReferenceRequest
                 Dim rptHidDocCode As New HtmlInputHidden
                 Dim chkApprov As New HtmlInputCheckBox
                 Dim rptTxtBox As New HtmlTextArea
-                Dim IsApprochecked As Boolean
-                IsApprochecked = True
 
                 For i As Integer = 0 To rptRequestDoctor.Items.Count - 1
                     rptlabDocName = rptRequestDoctor.Items(i).FindControl("lblDOCNAME")
@@ -693,14 +689,8 @@ Partial Public Class ReferenceRequest
 
                 Next
 
-                If dtNew.Rows.Count > 0 Then
-
-                    rptRequestDoctor.DataSource = dtNew
-                    rptRequestDoctor.DataBind()
-                Else
-                    rptRequestDoctor.DataSource = dtNew
-                    rptRequestDoctor.DataBind()
-                End If
+                rptRequestDoctor.DataSource = dtNew
+                rptRequestDoctor.DataBind()
             Case Else
 
         End Select
@@ -780,8 +770,6 @@ Partial Public Class ReferenceRequest
         Dim Objhidvsislno As New HtmlInputHidden
         Dim ObjhidCancel As New HtmlInputHidden
         Dim ObjhidClose As New HtmlInputHidden
-        Dim hidIPNo As New HtmlInputHidden
-        Dim tr1 As New HtmlTableRow
         Dim ForEventControls = New ForEventControls
         Dim objGenfun As New GenFunction
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
@@ -789,7 +777,6 @@ Partial Public Class ReferenceRequest
             Objhidvsislno = CType(e.Item.FindControl("hidVisitSlno"), HtmlInputHidden)
             ObjhidCancel = CType(e.Item.FindControl("hidCancel"), HtmlInputHidden)
             ObjhidClose = CType(e.Item.FindControl("hidClose"), HtmlInputHidden)
-            hidIPNo = CType(e.Item.FindControl("hidIpNo"), HtmlInputHidden)
             If lblReqtype.Text = "Admission" Then
                 If ObjhidCancel.Value.ToUpper() <> "Y" AndAlso ObjhidClose.Value <> "" Then
                     CType(e.Item.FindControl("imgReqstCon"), HtmlImage).Visible = True
