@@ -8,7 +8,7 @@ Partial Public Class ReferenceRequest
     Private _HospitalSettings As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
     Private _DoctorSettings As New Cylaza.Mediware.CAS.Core.DoctorSettingsDto
     Private _settings As New Cylaza.Mediware.CAS.Domain.SettingsBLL
-    Private flag As Integer = 0
+    Private advanceBookingFlag As Integer = 0
 
     Private Class ForEventControls
         Public Property ConvertCancelImgBtn As Web.UI.WebControls.ImageButton
@@ -770,7 +770,7 @@ Partial Public Class ReferenceRequest
         Dim Objhidvsislno As New HtmlInputHidden
         Dim ObjhidCancel As New HtmlInputHidden
         Dim ObjhidClose As New HtmlInputHidden
-        Dim ForEventControls = New ForEventControls
+        Dim objEventControls As New ForEventControls
         Dim objGenfun As New GenFunction
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
             Dim lblReqtype = CType(e.Item.FindControl("lblVisitType"), Label)
@@ -782,10 +782,10 @@ Partial Public Class ReferenceRequest
                     CType(e.Item.FindControl("imgReqstCon"), HtmlImage).Visible = True
                     CType(e.Item.FindControl("btnDel"), ImageButton).Visible = False
                 End If
-                ForEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
-                ChkConversionOfReferenecRequestConstrain(ForEventControls)
+                objEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
+                ChkConversionOfReferenceRequestConstrain(objEventControls)
 
-                If flag = 1 Then
+                If advanceBookingFlag = 1 Then
                     objGenfun.RunScript(Page, "$('.ADVBK').show();", True)
                 Else
                     objGenfun.RunScript(Page, "$('.ADVBK').css({display:'none'});", True)
@@ -796,9 +796,9 @@ Partial Public Class ReferenceRequest
                     CType(e.Item.FindControl("imgReqstCon"), HtmlImage).Visible = True
                     CType(e.Item.FindControl("btnDel"), ImageButton).Visible = False
                 End If
-                ForEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
-                ChkConversionOfReferenecRequestConstrain(ForEventControls)
-                flag = 1
+                objEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
+                ChkConversionOfReferenceRequestConstrain(objEventControls)
+                advanceBookingFlag = 1
                 objGenfun.RunScript(Page, "$('.ADVBK').show();", True)
             ElseIf lblReqtype.Text = "Consultation" Then
                 If ObjhidCancel.Value.ToUpper() <> "Y" Then
@@ -814,9 +814,9 @@ Partial Public Class ReferenceRequest
                     End If
 
                 End If
-                ForEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
-                ChkConversionOfReferenecRequestConstrain(ForEventControls)
-                If flag = 1 Then
+                objEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
+                ChkConversionOfReferenceRequestConstrain(objEventControls)
+                If advanceBookingFlag = 1 Then
                     objGenfun.RunScript(Page, "$('.ADVBK').show();", True)
                 Else
                     objGenfun.RunScript(Page, "$('.ADVBK').css({display:'none'});", True)
@@ -830,9 +830,9 @@ Partial Public Class ReferenceRequest
                     End If
 
                 End If
-                ForEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
-                ChkConversionOfReferenecRequestConstrain(ForEventControls)
-                If flag = 1 Then
+                objEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
+                ChkConversionOfReferenceRequestConstrain(objEventControls)
+                If advanceBookingFlag = 1 Then
                     objGenfun.RunScript(Page, "$('.ADVBK').show();", True)
                 Else
                     objGenfun.RunScript(Page, "$('.ADVBK').css({display:'none'});", True)
@@ -849,8 +849,8 @@ Partial Public Class ReferenceRequest
 
                 If ObjhidCancel.Value.ToUpper() <> "Y" And ObjhidClose.Value.ToUpper() = "Y" Then
                     If Objhidvsislno.Value <> "" Then
-                        ForEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
-                        ChkConversionOfReferenecRequestConstrain(ForEventControls)
+                        objEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
+                        ChkConversionOfReferenceRequestConstrain(objEventControls)
                     Else
                         CType(e.Item.FindControl("btnCancelConvert"), ImageButton).Visible = False
                     End If
@@ -859,7 +859,7 @@ Partial Public Class ReferenceRequest
                 End If
 
 
-                If flag = 1 Then
+                If advanceBookingFlag = 1 Then
                     objGenfun.RunScript(Page, "$('.ADVBK').show();", True)
                 Else
                     objGenfun.RunScript(Page, "$('.ADVBK').css({display:'none'});", True)
@@ -874,8 +874,8 @@ Partial Public Class ReferenceRequest
                     End If
                     If ObjhidCancel.Value.ToUpper() <> "Y" And ObjhidClose.Value.ToUpper() = "Y" Then
                         If Objhidvsislno.Value <> "" Then
-                            ForEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
-                            ChkConversionOfReferenecRequestConstrain(ForEventControls)
+                            objEventControls.ConvertCancelImgBtn = CType(e.Item.FindControl("btnCancelConvert"), ImageButton)
+                            ChkConversionOfReferenceRequestConstrain(objEventControls)
                         Else
                             CType(e.Item.FindControl("btnCancelConvert"), ImageButton).Visible = False
                         End If
@@ -884,7 +884,7 @@ Partial Public Class ReferenceRequest
                     End If
 
                 End If
-                If flag = 1 Then
+                If advanceBookingFlag = 1 Then
                     objGenfun.RunScript(Page, "$('.ADVBK').show();", True)
                 Else
                     objGenfun.RunScript(Page, "$('.ADVBK').css({display:'none'});", True)
@@ -945,7 +945,7 @@ Partial Public Class ReferenceRequest
 
     End Sub
 
-    Private Sub ChkConversionOfReferenecRequestConstrain(ByVal _controlBtn As ForEventControls)
+    Private Sub ChkConversionOfReferenceRequestConstrain(ByVal _controlBtn As ForEventControls)
         Dim objGenFx As New GenFunction
         Try
             _HospitalSettings = _settings.GetHospitalSettings()
