@@ -551,7 +551,7 @@ Partial Public Class ReferenceRequest
 
                 If Request("Cmodule") = "WE" Then
                     Dim VisitDate As DateTime
-                    ModuleCode = Request("Cmodule").ToString
+                    ModuleCode = Request("Cmodule")
                     If Not objGenFun.ConvertToDate(Request("VisitDate"), VisitDate, "dd/MM/yyyy") Then
                         Return False
                     End If
@@ -744,7 +744,7 @@ Partial Public Class ReferenceRequest
 
     Protected Sub rptPreviousPresc_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.RepeaterCommandEventArgs) Handles rptPreviousPresc.ItemCommand
 
-        Select Case e.CommandName.ToString()
+        Select Case e.CommandName
             Case "DelRow"
                 Dim VisitNo As String = e.CommandArgument
                 hdnVisitNoForCancel.Value = VisitNo
@@ -762,7 +762,7 @@ Partial Public Class ReferenceRequest
                 objgenfunction.RunScript(Page, "$('#btnEditRef').click();", True)
         End Select
 
-        hdnCancelActionFor.Value = e.CommandName()
+        hdnCancelActionFor.Value = e.CommandName
     End Sub
 
     Protected Sub rptPreviousPresc_ItemDataBound(ByVal sender As Object, ByVal e As RepeaterItemEventArgs) Handles rptPreviousPresc.ItemDataBound
